@@ -13,31 +13,31 @@ Public Class SetupCrystalReport
             ' Each installer has its own Try, so a missing file or failed start skips only that
             ' one and the rest still run.
             Try
-                Dim procC52008x32 As System.Diagnostics.Process
-                procC52008x32 = System.Diagnostics.Process.Start(Application.StartupPath & "\Component\CrystalReports\CRRedist2005_x86.msi")
+                Dim procCR2005x86 As System.Diagnostics.Process
+                procCR2005x86 = System.Diagnostics.Process.Start(Application.StartupPath & "\Component\CrystalReports\CRRedist2005_x86.msi")
                 ' Waiting makes the installers run strictly one after another.
-                procC52008x32.WaitForExit()
+                procCR2005x86.WaitForExit()
             Catch ex As Exception
             End Try
             Try
-                Dim procC52008x32 As System.Diagnostics.Process
-                procC52008x32 = System.Diagnostics.Process.Start(Application.StartupPath & "\Component\CrystalReports\CRRedist2008_x86.msi")
-                procC52008x32.WaitForExit()
+                Dim procCR2008x86 As System.Diagnostics.Process
+                procCR2008x86 = System.Diagnostics.Process.Start(Application.StartupPath & "\Component\CrystalReports\CRRedist2008_x86.msi")
+                procCR2008x86.WaitForExit()
             Catch ex As Exception
             End Try
 
             'Install Crystal Reports runtime x64
             Try
-                Dim procC52008x64 As System.Diagnostics.Process
-                procC52008x64 = System.Diagnostics.Process.Start(Application.StartupPath & "\Component\CrystalReports\CRRedist2005_x64.msi")
-                procC52008x64.WaitForExit()
+                Dim procCR2005x64 As System.Diagnostics.Process
+                procCR2005x64 = System.Diagnostics.Process.Start(Application.StartupPath & "\Component\CrystalReports\CRRedist2005_x64.msi")
+                procCR2005x64.WaitForExit()
             Catch ex As Exception
 
             End Try
             Try
-                Dim procC52008x64 As System.Diagnostics.Process
-                procC52008x64 = System.Diagnostics.Process.Start(Application.StartupPath & "\Component\CrystalReports\CRRedist2008_x64.msi")
-                procC52008x64.WaitForExit()
+                Dim procCR2008x64 As System.Diagnostics.Process
+                procCR2008x64 = System.Diagnostics.Process.Start(Application.StartupPath & "\Component\CrystalReports\CRRedist2008_x64.msi")
+                procCR2008x64.WaitForExit()
             Catch ex As Exception
 
             End Try
