@@ -6,7 +6,6 @@ Public Class SetupCrystalReport
     ''' shown.
     ''' </summary>
     Private Sub SetupCrystalReport_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim StrQuery As String = ""
         Try
             'Install Crystal Reports runtime x86
             Application.DoEvents()
